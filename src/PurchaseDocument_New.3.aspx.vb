@@ -29,8 +29,6 @@ Partial Class Inventory_PurchaseDocument_New
     'URL parameter
 
     'Confirm Dialog
-    Private msgCancel As String
-    Private msgDelete As String
 
 #End Region
 

@@ -1,0 +1,43 @@
+-- Tables of the purchase order page. Table names keep the case the page's SQL uses.
+CREATE TABLE staffs (StaffID INT PRIMARY KEY, StaffCode VARCHAR(50) NOT NULL, StaffPassword VARCHAR(100) NOT NULL,
+  StaffFirstName VARCHAR(100) NOT NULL, StaffLastName VARCHAR(100) NOT NULL, StaffRoleID INT NOT NULL);
+CREATE TABLE staffpermission (StaffRoleID INT NOT NULL, PermissionItemID INT NOT NULL, PRIMARY KEY (StaffRoleID, PermissionItemID));
+CREATE TABLE shops (ShopID INT PRIMARY KEY, ShopName VARCHAR(100) NOT NULL);
+CREATE TABLE staffroleshop (StaffRoleID INT NOT NULL, ShopID INT NOT NULL, PRIMARY KEY (StaffRoleID, ShopID));
+CREATE TABLE shophqaddress (ShopID INT PRIMARY KEY, IPConnection VARCHAR(100) NOT NULL, DatabaseName VARCHAR(64) NOT NULL);
+CREATE TABLE staffaccessdocument (StaffID INT NOT NULL, DocumentTypeID INT NOT NULL, DocumentID INT NOT NULL, ShopID INT NOT NULL);
+CREATE TABLE companyprofile (CompanyID INT PRIMARY KEY, CompanyName VARCHAR(200));
+CREATE TABLE vendorgroup (VendorGroupID INT PRIMARY KEY, VendorGroupName VARCHAR(100) NOT NULL, ShopID INT NOT NULL);
+CREATE TABLE vendors (VendorID INT PRIMARY KEY, VendorGroupID INT NOT NULL, ShopID INT NOT NULL, VendorName VARCHAR(200) NOT NULL,
+  VendorTermOfPayment INT NOT NULL DEFAULT 0, VendorCreditDay INT NOT NULL DEFAULT 0);
+CREATE TABLE materials (MaterialID INT PRIMARY KEY, MaterialCode VARCHAR(50) NOT NULL UNIQUE, MaterialName VARCHAR(200) NOT NULL,
+  MaterialTaxType INT NOT NULL DEFAULT 2);
+CREATE TABLE units (UnitID INT PRIMARY KEY, UnitName VARCHAR(50) NOT NULL);
+CREATE TABLE materialunit (MaterialID INT NOT NULL, UnitID INT NOT NULL, DefaultPrice DECIMAL(18,4) NOT NULL DEFAULT 0,
+  IsDefault TINYINT NOT NULL DEFAULT 0, PRIMARY KEY (MaterialID, UnitID));
+CREATE TABLE mappingsuppliermaterialcode (MaterialCode VARCHAR(50) PRIMARY KEY, SupplierMaterialCode VARCHAR(50) NOT NULL);
+CREATE TABLE documenttype (DocumentTypeID INT PRIMARY KEY, DocumentTypeName VARCHAR(100) NOT NULL, DocumentTypeHeader VARCHAR(10) NOT NULL);
+CREATE TABLE documenttypeproperty (DocumentTypeID INT PRIMARY KEY, CanEditOnlyAmount INT NOT NULL DEFAULT 0,
+  NewDocumentOnlyFromTemplate INT NOT NULL DEFAULT 0, DisplayLastOrderAmountInDocDetail INT NOT NULL DEFAULT 0);
+CREATE TABLE document (DocumentID INT AUTO_INCREMENT PRIMARY KEY, ShopID INT NOT NULL, DocumentTypeID INT NOT NULL,
+  DocumentStatus INT NOT NULL DEFAULT 0, DocumentNumber VARCHAR(30) NOT NULL DEFAULT '', DocumentDate DATETIME NULL, DueDate DATETIME NULL,
+  VendorID INT NOT NULL DEFAULT 0, VendorGroupID INT NOT NULL DEFAULT 0, VendorShopID INT NOT NULL DEFAULT 0,
+  TermOfPayment INT NOT NULL DEFAULT 0, CreditDay INT NOT NULL DEFAULT 0, DocumentRefNumber VARCHAR(100) NOT NULL DEFAULT '',
+  DocumentNote VARCHAR(500) NOT NULL DEFAULT '', InsertStaffID INT NOT NULL DEFAULT 0, UpdateStaffID INT NOT NULL DEFAULT 0,
+  ApproveStaffID INT NOT NULL DEFAULT 0, CancelStaffID INT NOT NULL DEFAULT 0, InsertDate DATETIME NOT NULL,
+  DocumentHeader INT NOT NULL DEFAULT 0, TemplateID INT NOT NULL DEFAULT 0, TemplateShopID INT NOT NULL DEFAULT 0);
+CREATE TABLE docdetail (DocDetailID INT AUTO_INCREMENT PRIMARY KEY, DocumentID INT NOT NULL, ShopID INT NOT NULL,
+  MaterialID INT NOT NULL, UnitID INT NOT NULL, Amount DECIMAL(18,4) NOT NULL, PricePerUnit DECIMAL(18,4) NOT NULL,
+  DiscountAmount DECIMAL(18,4) NOT NULL DEFAULT 0, DiscountPercent DECIMAL(18,4) NOT NULL DEFAULT 0,
+  MaterialDiscount DECIMAL(18,4) NOT NULL DEFAULT 0, MaterialNetPrice DECIMAL(18,4) NOT NULL DEFAULT 0,
+  MaterialVAT DECIMAL(18,4) NOT NULL DEFAULT 0, MaterialVATType INT NOT NULL DEFAULT 0);
+CREATE TABLE documenttemplate (TemplateID INT NOT NULL, ShopID INT NOT NULL, TemplateName VARCHAR(100) NOT NULL,
+  VendorID INT NOT NULL DEFAULT 0, VendorGroupID INT NOT NULL DEFAULT 0, LockAddNewDocDetail INT NOT NULL DEFAULT 0,
+  PRIMARY KEY (TemplateID, ShopID));
+CREATE TABLE documenttemplatedetail (TemplateID INT NOT NULL, ShopID INT NOT NULL, MaterialID INT NOT NULL, UnitID INT NOT NULL,
+  Amount DECIMAL(18,4) NOT NULL, PricePerUnit DECIMAL(18,4) NOT NULL, MaterialVATType INT NOT NULL DEFAULT 2);
+CREATE TABLE ProgramPropertyValue (ProgramTypeID INT NOT NULL, KeyID INT NOT NULL, PropertyID INT NOT NULL, PropertyValue VARCHAR(200) NOT NULL,
+  PRIMARY KEY (ProgramTypeID, KeyID, PropertyID));
+-- One row: the program's own settings.
+CREATE TABLE globalproperty (HasTemplateFeature INT NOT NULL, CreateConnectionDatabasePODocument INT NOT NULL,
+  VATPercent DECIMAL(9,4) NOT NULL, CurrencyFormat VARCHAR(20) NOT NULL, MaterialQtyFormat VARCHAR(20) NOT NULL);
