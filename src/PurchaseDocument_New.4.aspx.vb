@@ -520,6 +520,12 @@ Partial Class Inventory_PurchaseDocument_New
             Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, MaterialCode, materialName)
             If data.Count > 0 Then
                 btnSaveMaterial.Disabled = False
+                ' A change in the editor keeps what was typed or chosen; the first load shows the
+                ' line's stored figures.
+                If actionBy <> FocusControl.Initail Then
+                    Amount = txtAmount.Text : Discount = txtDiscount.Text : VAT = ddlVAT.SelectedValue : UnitData = ddlUnit.SelectedValue
+                    ddlDiscount.SelectedValue = If(DiscountType, 2, 1)
+                End If
                 txtCode.Text = MaterialCode
                 txtAmount.Text = Amount.ToString(formatObject.MaterialQtyFormat, InvC)
                 lbMaterialName.Text = Server.HtmlEncode(data(0).MaterialName)

@@ -424,4 +424,28 @@ Partial Class Inventory_PurchaseDocument_New
     Protected Sub txtCode_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtCode.TextChanged
         InitailMaterialInControl(FocusControl.Code)
     End Sub
+
+    Protected Sub txtAmount_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtAmount.TextChanged
+        SetMaterialInControl(FocusControl.Amount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub txtPricePerUnit_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtPricePerUnit.TextChanged
+        SetMaterialInControl(FocusControl.Price, txtCode.Text, False)
+    End Sub
+
+    Protected Sub txtDiscount_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtDiscount.TextChanged
+        SetMaterialInControl(FocusControl.Discount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub ddlDiscount_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ddlDiscount.SelectedIndexChanged
+        SetMaterialInControl(FocusControl.isDiscount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub ddlVAT_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ddlVAT.SelectedIndexChanged
+        SetMaterialInControl(FocusControl.VAT, txtCode.Text, False)
+    End Sub
+
+    Protected Sub ddlUnit_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ddlUnit.SelectedIndexChanged
+        SetMaterialInControl(FocusControl.Unit, txtCode.Text, False)
+    End Sub
 End Class

@@ -285,6 +285,28 @@ Partial Public Class Inventory_PurchaseDocument_New
         End Try
         Return serializer.Serialize(res)
     End Function
+
+    Protected Sub btnAppove_ServerClick(sender As Object, e As EventArgs) Handles btnAppove.ServerClick
+        If checkConHQ = True Then
+            Dim res As ResultsData = New JavaScriptSerializer().Deserialize(Of ResultsData)(ApproveDocumentByStaff(Request.Form("txtUser"), Request.Form("txtPass")))
+            If res.Status = True Then
+                Response.Redirect("PurchaseDocument_New.aspx?Action=1&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
+            Else
+                msgResponse.Text = res.ResultText
+            End If
+        End If
+    End Sub
+
+    Protected Sub btnCancelDocment_ServerClick(sender As Object, e As EventArgs) Handles btnCancelDocment.ServerClick
+        If checkConHQ = True Then
+            Dim resultText As String = ""
+            If LoadNewDocument(hdfDocumentShopID.Value, hdfDocumentID.Value, 0, 0, resultText) = True AndAlso CancelDocment(docData, resultText) = True Then
+                Response.Redirect("PurchaseDocument_New.aspx?Action=1&DocumentID=" & docData.DocumentID & "&DocumentShopID=" & docData.DocumentShopID & pms_url)
+            Else
+                msgResponse.Text = resultText
+            End If
+        End If
+    End Sub
 #End Region
     Protected Sub btnEditDocumentfromTemplate_ServerClick(sender As Object, e As EventArgs) Handles btnEditDocumentfromTemplate.ServerClick
         Dim strOpenPopup As String = ""

@@ -461,10 +461,11 @@ Partial Class Inventory_PurchaseDocument_New
             ddlUnit.Items(0).Value = -1
         End If
         ' When no unit matched, currentMaterialUnitID stays 0, so the unit selection and the price
-        ' box keep whatever they held before.
+        ' box keep whatever they held before. A new material takes the unit's price; the other
+        ' changes keep the price in the box.
         If currentMaterialUnitID > 0 Then
             ddlUnit.SelectedValue = currentMaterialUnitID        'Set default unit
-            txtPricePerUnit.Text = currentMaterialPrice.ToString(formatObject.CurrencyFormat, InvC)
+            If actionby = FocusControl.Code Then txtPricePerUnit.Text = currentMaterialPrice.ToString(formatObject.CurrencyFormat, InvC)
         End If
         Select Case actionby
             Case FocusControl.Unit
@@ -549,9 +550,9 @@ Partial Class Inventory_PurchaseDocument_New
                         discount = CDec(txtDiscount.Text)
                     End If
 
+                    ddlVAT.SelectedValue = materialFromSearch(0).MaterialTaxType
                     total = objInv.CalculateMaterialTotalPrice(amount, price, discount, isDiscountInPercent, ddlVAT.SelectedValue)
                     lbTotal.Text = total.ToString(formatObject.CurrencyFormat, InvC)
-                    ddlVAT.SelectedValue = materialFromSearch(0).MaterialTaxType
                 Else
                     ' With no match, saving is disabled and the line fields are reset. UnitName
                     ' with material 0 rebuilds the unit list for no material.
