@@ -15,6 +15,7 @@
         tr.row0 { background: #f7f7f7; }
         .buttons button { margin: 2px; }
         .r { text-align: right; }
+        td.supplier:empty { display: none; }
     </style>
 </head>
 <body>
@@ -111,7 +112,7 @@
                     <td runat="server"><button id="btnDelete" runat="server" type="button"></button><button id="btnCancelMaterial" runat="server" type="button"></button></td>
                     <td runat="server"></td>
                     <td runat="server"><asp:TextBox ID="txtCode" runat="server" AutoPostBack="true" Width="80" /><button id="btnSearchMaterial" runat="server" type="button">...</button></td>
-                    <td runat="server"><asp:Label ID="lbMaterialSupplier" runat="server" /></td>
+                    <td runat="server" class="supplier"><asp:Label ID="lbMaterialSupplier" runat="server" /></td>
                     <td runat="server"><asp:Label ID="lbMaterialName" runat="server" /></td>
                     <td runat="server"><asp:TextBox ID="txtAmount" runat="server" AutoPostBack="true" Width="70" /></td>
                     <td runat="server"><asp:DropDownList ID="ddlUnit" runat="server" AutoPostBack="true" /></td>

@@ -98,7 +98,8 @@ Namespace ClsWebInventory
 
             Public Shared Function Month(ByVal langID As Integer) As List(Of DropDownListDate_Data)
                 Dim result As List(Of DropDownListDate_Data) = Empty()
-                Dim names As String() = New CultureInfo(If(langID = 1, "th-TH", "en-US")).DateTimeFormat.MonthNames
+                Dim names As String() = If(langID = 1, {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"},
+                                                 CultureInfo.InvariantCulture.DateTimeFormat.MonthNames)
                 For m As Integer = 1 To 12
                     result.Add(New DropDownListDate_Data With {.Value = m, .Text = names(m - 1)})
                 Next
