@@ -2,7 +2,7 @@ Public Class ApproveTests
     Inherits PageTest
 
     Private Function Approve(ByVal code As String, ByVal password As String) As Site
-        Return Browser.PostBack("btnAppove", New Dictionary(Of String, String) From {{"txtUser", code}, {"txtPass", password}})
+        Return Browser.PostBack("btnAppove", Fields("txtUser", code, "txtPass", password))
     End Function
 
     <Fact>

@@ -16,12 +16,9 @@ Public Class HeaderTests
     <Fact>
     Public Sub SaveStoresTheHeaderAndMakesTheDocumentWorking()
         Browser.SignIn().PostBack("btnCreateDocument")
-        Browser.PostBack("ddlVendorGroup", New Dictionary(Of String, String) From {{"ddlVendorGroup", "2"}})
-        Browser.PostBack("ddlVendor", New Dictionary(Of String, String) From {{"ddlVendor", "3"}})
-        Browser.PostBack("btnSave", New Dictionary(Of String, String) From {
-            {"ddlAccountData", "2"}, {"txtInvoice", "INV-77"}, {"ddlTermOfPayment", "1"}, {"txtDay", "45"}, {"txtNote", "Rush order"},
-            {"RdoDocs_DdlDay", "3"}, {"RdoDocs_DdlMonth", "2"}, {"RdoDues_DdlDay", "9"}, {"RdoDues_DdlMonth", "3"}, {"RdoDues_DdlYear", CStr(Now.Year)},
-            {"ddlHourFromTime", "14"}, {"ddlMinuteFromTime", "30"}})
+        Browser.PostBack("ddlVendorGroup", Fields("ddlVendorGroup", "2"))
+        Browser.PostBack("ddlVendor", Fields("ddlVendor", "3"))
+        Browser.PostBack("btnSave", Fields("ddlAccountData", "2", "txtInvoice", "INV-77", "ddlTermOfPayment", "1", "txtDay", "45", "txtNote", "Rush order", "RdoDocs_DdlDay", "3", "RdoDocs_DdlMonth", "2", "RdoDues_DdlDay", "9", "RdoDues_DdlMonth", "3", "RdoDues_DdlYear", CStr(Now.Year), "ddlHourFromTime", "14", "ddlMinuteFromTime", "30"))
         Assert.Equal("2", Browser.Query("Action"))
         Dim id As Integer = CInt(Browser.Query("DocumentID"))
         Assert.Equal(String.Format("1|{0}-02-03|{0}-03-09 14:30|3|2|2|1|45|INV-77|Rush order|2|1", Now.Year),
@@ -34,10 +31,10 @@ Public Class HeaderTests
     Public Sub SaveRefusesAMissingDueDayAndADateThatDoesNotExist()
         Browser.SignIn().PostBack("btnCreateDocument")
         Dim id As Integer = CInt(Browser.Query("DocumentID"))
-        Browser.PostBack("ddlVendorGroup", New Dictionary(Of String, String) From {{"ddlVendorGroup", "1"}})
-        Browser.PostBack("btnSave", New Dictionary(Of String, String) From {{"ddlVendor", "1"}})
+        Browser.PostBack("ddlVendorGroup", Fields("ddlVendorGroup", "1"))
+        Browser.PostBack("btnSave", Fields("ddlVendor", "1"))
         Assert.Contains("alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง')", Browser.Html)
-        Browser.PostBack("btnSave", New Dictionary(Of String, String) From {{"ddlVendor", "1"}, {"RdoDocs_DdlDay", "31"}, {"RdoDocs_DdlMonth", "2"}, {"RdoDues_DdlDay", "1"}, {"RdoDues_DdlMonth", "3"}, {"RdoDues_DdlYear", CStr(Now.Year)}})
+        Browser.PostBack("btnSave", Fields("ddlVendor", "1", "RdoDocs_DdlDay", "31", "RdoDocs_DdlMonth", "2", "RdoDues_DdlDay", "1", "RdoDues_DdlMonth", "3", "RdoDues_DdlYear", CStr(Now.Year)))
         Assert.Contains("alert('! ตรวจสอบการเลือกวันที่เอกสารใหม่อีกครั้ง')", Browser.Html)
         Assert.Equal(0, CInt(Db("SELECT DocumentStatus FROM document WHERE DocumentID=@p0", id)))
     End Sub
@@ -45,9 +42,9 @@ Public Class HeaderTests
     <Fact>
     Public Sub VendorGroupListsItsVendorsAndVendorFillsItsTerms()
         Browser.SignIn().PostBack("btnCreateDocument")
-        Browser.PostBack("ddlVendorGroup", New Dictionary(Of String, String) From {{"ddlVendorGroup", "1"}})
+        Browser.PostBack("ddlVendorGroup", Fields("ddlVendorGroup", "1"))
         Assert.Equal({"-- Select --", "Bangkok Fresh Market", "Green Farm"}, Browser.Options("ddlVendor"))
-        Browser.PostBack("ddlVendor", New Dictionary(Of String, String) From {{"ddlVendor", "1"}})
+        Browser.PostBack("ddlVendor", Fields("ddlVendor", "1"))
         Assert.Equal("1", Browser.Selected("ddlTermOfPayment"))
         Assert.Equal("30", Browser.Value("txtDay"))
         Browser.Open("Action=1&DocumentID=" & Browser.Query("DocumentID") & "&DocumentShopID=1&vendorGroupID=2&vendorID=3&creditterm=1&creditday=15")

@@ -1,14 +1,6 @@
 Public Class LineTests
     Inherits PageTest
 
-    Private Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
-
     <Fact>
     Public Sub CodeShowsTheMaterialAndAnUnknownCodeShowsNoData()
         WorkingDocument()

@@ -15,7 +15,7 @@ Public Class Site
     Public Url As Uri
 
     Public Function SignIn(Optional ByVal lang As Integer = 2, Optional ByVal code As String = "tester") As Site
-        Return Send("logout.aspx", New Dictionary(Of String, String) From {{"code", code}, {"password", "secret"}, {"lang", lang}})
+        Return Send("logout.aspx", Fields("code", code, "password", "secret", "lang", lang))
     End Function
 
     Public Function Open(Optional ByVal query As String = "", Optional ByVal path As String = Page) As Site
@@ -127,15 +127,26 @@ Public MustInherit Class PageTest
     ''' <summary>Signs in, creates a document and saves its header with vendor 1 of group 1; the page is then at Action=2.</summary>
     Protected Function WorkingDocument() As Integer
         Browser.SignIn().Open().PostBack("btnCreateDocument")
-        Browser.PostBack("ddlVendorGroup", New Dictionary(Of String, String) From {{"ddlVendorGroup", "1"}})
-        Browser.PostBack("btnSave", New Dictionary(Of String, String) From {{"ddlVendor", "1"}, {"RdoDues_DdlDay", "20"}, {"RdoDues_DdlMonth", "12"}, {"RdoDues_DdlYear", CStr(Now.Year)}})
+        Browser.PostBack("ddlVendorGroup", Fields("ddlVendorGroup", "1"))
+        Browser.PostBack("btnSave", Fields("ddlVendor", "1", "RdoDues_DdlDay", "20", "RdoDues_DdlMonth", "12", "RdoDues_DdlYear", CStr(Now.Year)))
         Assert.Equal("2", Browser.Query("Action"))
         Return CInt(Browser.Query("DocumentID"))
     End Function
 
     ''' <summary>Types a material code into the line editor and saves the line.</summary>
-    Protected Sub AddLine(ByVal code As String, Optional ByVal fields As Dictionary(Of String, String) = Nothing)
-        Browser.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", code}})
-        Browser.PostBack("btnSaveMaterial", fields)
+    Protected Sub AddLine(ByVal code As String, Optional ByVal editorFields As Dictionary(Of String, String) = Nothing)
+        Browser.PostBack("txtCode", Fields("txtCode", code))
+        Browser.PostBack("btnSaveMaterial", editorFields)
     End Sub
 End Class
+
+Public Module FormFields
+    ''' <summary>Form fields from name, value pairs.</summary>
+    Public Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            result(pairs(i)) = pairs(i + 1)
+        Next
+        Return result
+    End Function
+End Module

@@ -59,7 +59,7 @@ Public Class SourceDocumentTests
         Db("UPDATE documenttemplate SET LockAddNewDocDetail=1")
         Browser.SignIn().Open("Action=5&DocumentID=1&DocumentShopID=1")
         Dim id As Integer = CInt(Browser.Query("DocumentID"))
-        Browser.PostBack("btnSave", New Dictionary(Of String, String) From {{"RdoDues_DdlDay", "1"}, {"RdoDues_DdlMonth", "1"}, {"RdoDues_DdlYear", CStr(Now.Year)}})
+        Browser.PostBack("btnSave", Fields("RdoDues_DdlDay", "1", "RdoDues_DdlMonth", "1", "RdoDues_DdlYear", CStr(Now.Year)))
         Dim first As Object = Db("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID=@p0", id)
         Browser.Open("Action=3&ModeEdit=1&DocDetailID=" & first & "&DocumentID=" & id & "&DocumentShopID=1")
         Assert.Contains("Fish sauce", Browser.Text("tr2"))
