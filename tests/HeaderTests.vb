@@ -28,7 +28,7 @@ Public Class HeaderTests
     End Sub
 
     <Fact>
-    Public Sub SaveRefusesAMissingDueDayAndADateThatDoesNotExist()
+    Public Sub SaveRefusesAMissingDueDayADateThatDoesNotExistAndNoVendor()
         Browser.SignIn().PostBack("btnCreateDocument")
         Dim id As Integer = CInt(Browser.Query("DocumentID"))
         Browser.PostBack("ddlVendorGroup", Fields("ddlVendorGroup", "1"))
@@ -36,6 +36,7 @@ Public Class HeaderTests
         Assert.Contains("alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง')", Browser.Html)
         Browser.PostBack("btnSave", Fields("ddlVendor", "1", "RdoDocs_DdlDay", "31", "RdoDocs_DdlMonth", "2", "RdoDues_DdlDay", "1", "RdoDues_DdlMonth", "3", "RdoDues_DdlYear", CStr(Now.Year)))
         Assert.Contains("alert('! ตรวจสอบการเลือกวันที่เอกสารใหม่อีกครั้ง')", Browser.Html)
+        Browser.PostBack("btnSave", Fields("ddlVendor", "0", "RdoDues_DdlDay", "1", "RdoDues_DdlMonth", "3", "RdoDues_DdlYear", CStr(Now.Year)))
         Assert.Equal(0, CInt(Db("SELECT DocumentStatus FROM document WHERE DocumentID=@p0", id)))
     End Sub
 
