@@ -18,7 +18,6 @@ Namespace POSMySQL.POSControl
             builder.Password = ConfigurationManager.AppSettings("DBPassword")
             builder.CharacterSet = "utf8mb4"
             builder.SslMode = MySqlSslMode.None
-            builder.AllowUserVariables = True
             Dim cnn As New MySqlConnection(builder.ConnectionString)
             cnn.Open()
             Return cnn
