@@ -156,7 +156,7 @@ Partial Class Inventory_PurchaseDocument_New
             If POConnection = 99 Then
 
                 Dim lstIPConnection As New List(Of IPConnection_Data)
-                If (IsNumeric(Request.QueryString("Action"))) And CDbl(Request.QueryString("Action")) = 2 Then
+                If (IsNumeric(Request.QueryString("Action"))) AndAlso CDbl(Request.QueryString("Action")) = 2 Then
                     lstIPConnection = Shops.GetIPConnection(objDB, objCnn, Request.QueryString("DocumentShopID"), ResultText)
                 ElseIf (ddlInv.SelectedValue = "") Then
                     lstIPConnection = Shops.GetIPConnection(objDB, objCnn, 1, ResultText)

@@ -45,7 +45,7 @@ Partial Class Inventory_PurchaseDocument_New
 
         ' Discount type value 2 is a percent discount and 1 is an amount discount. This reads the
         ' posted choice before ddlDiscount is reset to 1 further down, so the editor total below
-        ' uses what the user selected.
+        ' uses what the user selected; the first load of an edited line takes its stored type.
         If ddlDiscount.SelectedValue = 2 Then
             DiscountType = True
         End If
@@ -387,9 +387,8 @@ Partial Class Inventory_PurchaseDocument_New
                         End If
 
                         strMaterial1.Append("<td style=""text-align:center;"">" & num & "</td>")
-                        ' Rows after the edited line use the template lock flag instead of the
-                        ' template-only flag to decide on the checkbox and link.
-                        If objDocData.DocumentStatus = 1 And isLockAddDocDetail = 0 Then
+                        ' Rows after the edited line follow the same rule as the rows before it.
+                        If objDocData.DocumentStatus = 1 And canAddDocDetailOnlyFromTemplate = 0 Then
                             strMaterial1.Append("<td style=""text-align:center;"">" _
                             & "<input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList.Item(i).DocDetailID & """>" _
                             & "</td>")
@@ -520,11 +519,13 @@ Partial Class Inventory_PurchaseDocument_New
             Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, MaterialCode, materialName)
             If data.Count > 0 Then
                 btnSaveMaterial.Disabled = False
-                ' A change in the editor keeps what was typed or chosen; the first load shows the
-                ' line's stored figures.
+                ' A change in the editor keeps what was typed or chosen, a blank or non-numeric box
+                ' counting as 0; the first load shows the line's stored figures and discount type.
                 If actionBy <> FocusControl.Initail Then
-                    Amount = txtAmount.Text : Discount = txtDiscount.Text : VAT = ddlVAT.SelectedValue : UnitData = ddlUnit.SelectedValue
+                    Amount = If(IsNumeric(txtAmount.Text), CDec(txtAmount.Text), 0D) : Discount = If(IsNumeric(txtDiscount.Text), CDec(txtDiscount.Text), 0D) : VAT = ddlVAT.SelectedValue : UnitData = ddlUnit.SelectedValue
                     ddlDiscount.SelectedValue = If(DiscountType, 2, 1)
+                Else
+                    DiscountType = (ddlDiscount.SelectedValue = 2)
                 End If
                 txtCode.Text = MaterialCode
                 txtAmount.Text = Amount.ToString(formatObject.MaterialQtyFormat, InvC)
@@ -540,7 +541,7 @@ Partial Class Inventory_PurchaseDocument_New
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
                         ' Amount, price, discount and VAT postbacks keep the typed price. Every
                         ' other action writes the stored line price into the box.
-                        Price = txtPricePerUnit.Text
+                        Price = If(IsNumeric(txtPricePerUnit.Text), CDec(txtPricePerUnit.Text), 0D)
                         Total = objInv.CalculateMaterialTotalPrice(Amount, Price, Discount, DiscountType, VAT)
                     Case Else
                         txtPricePerUnit.Text = Price

@@ -28,8 +28,8 @@ Partial Class Inventory_PurchaseDocument_New
             SearchMaterialCode = materialCode
         End If
 
-        materialAmount = txtAmount.Text
-        materialDiscount = txtDiscount.Text
+        If IsNumeric(txtAmount.Text) Then materialAmount = txtAmount.Text
+        If IsNumeric(txtDiscount.Text) Then materialDiscount = txtDiscount.Text
         If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) = True Then
             DisableButton(docData)
 
@@ -290,7 +290,7 @@ Partial Class Inventory_PurchaseDocument_New
             Dim resultText As String = ""
             Dim NewshopID() As String
             Dim showDocText(2) As String
-            If RdoDues_DdlDay.SelectedValue = -1 Or RdoDues_DdlMonth.SelectedValue < -1 Or RdoDues_DdlYear.SelectedValue < -1 Then
+            If RdoDues_DdlDay.SelectedValue = -1 Or RdoDues_DdlMonth.SelectedValue = -1 Or RdoDues_DdlYear.SelectedValue = -1 Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "StockAlert", "alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง');", True)
             Else
                 Dim newDueDate As New DateTime
@@ -315,6 +315,7 @@ Partial Class Inventory_PurchaseDocument_New
                         Try
                             newDueDate = New DateTime(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlDay.SelectedValue, ddlHourFromTime.SelectedValue, ddlMinuteFromTime.SelectedValue, 0)
                         Catch ex As Exception
+                            Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "StockAlert", "alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง');", True)
                             Exit Sub
                         End Try
                     Else
@@ -374,6 +375,7 @@ Partial Class Inventory_PurchaseDocument_New
                             Try
                                 newDueDate = New DateTime(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlDay.SelectedValue, ddlHourFromTime.SelectedValue, ddlMinuteFromTime.SelectedValue, 0)
                             Catch ex As Exception
+                                Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "StockAlert", "alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง');", True)
                                 Exit Sub
                             End Try
                         Else

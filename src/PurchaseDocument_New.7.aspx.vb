@@ -78,6 +78,7 @@ Partial Public Class Inventory_PurchaseDocument_New
             End If
 
         Catch ex As Exception
+            msgResponse.Text = msgCheckMaterial
         End Try
     End Sub
 

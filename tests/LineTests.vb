@@ -65,9 +65,24 @@ Public Class LineTests
         Assert.Equal({"2,470.00", "136.00", "2,334.00", "126.00", "2,460.00"},
                      {Browser.Text("lbSubTotal"), Browser.Text("lbDiscount"), Browser.Text("lbNetPrice"), Browser.Text("lbTotalVAT"), Browser.Text("lbGrandTotal")})
         Assert.DoesNotContain("SUP-RICE-25", Browser.Html)
+        Browser.Open("Action=3&ModeEdit=1&DocDetailID=" & CStr(Db("SELECT DocDetailID FROM docdetail WHERE DocumentID=@p0 AND MaterialID=2", CInt(Browser.Query("DocumentID")))) & "&DocumentID=" & Browser.Query("DocumentID") & "&DocumentShopID=1")
+        Assert.Equal("2", Browser.Selected("ddlDiscount"))
+        Assert.Equal("324.00", Browser.Text("lbTotal"))
         Db("UPDATE ProgramPropertyValue SET PropertyValue='1' WHERE PropertyID=24")
         Browser.Open("Action=2&DocumentID=" & Browser.Query("DocumentID") & "&DocumentShopID=1")
         Assert.Contains(">SUP-RICE-25</td>", Browser.Text("tr1"))
+    End Sub
+
+    <Fact>
+    Public Sub ABlankBoxCountsAsZeroAndAFailedSaveItemShowsTheMessage()
+        Dim id As Integer = WorkingDocument()
+        AddLine("M001")
+        Browser.PostBack("txtCode", Fields("txtCode", "M001"))
+        Assert.Equal("0.00", Browser.PostBack("txtAmount", Fields("txtAmount", "")).Text("lbTotal"))
+        Browser.PostBack("btnSaveMaterial", Fields("hdfMaterialID", ""))
+        Assert.Equal("Please check the material.", Browser.Text("msgResponse"))
+        Browser.Open("Action=3&ModeEdit=1&DocDetailID=" & CStr(Db("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID=@p0", id)) & "&DocumentID=" & id & "&DocumentShopID=1")
+        Assert.Equal("0.00", Browser.PostBack("txtAmount", Fields("txtAmount", "", "txtPricePerUnit", "")).Text("lbTotal"))
     End Sub
 
     <Fact>

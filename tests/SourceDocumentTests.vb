@@ -55,17 +55,15 @@ Public Class SourceDocumentTests
     End Sub
 
     <Fact>
-    Public Sub ALockedTemplateTakesTheCheckboxAndLinkOffTheRowsAfterTheEditor()
-        Db("UPDATE documenttemplate SET LockAddNewDocDetail=1")
+    Public Sub TemplateOnlyLinesAfterTheEditorHaveNoCheckboxOrLink()
         Browser.SignIn().Open("Action=5&DocumentID=1&DocumentShopID=1")
         Dim id As Integer = CInt(Browser.Query("DocumentID"))
         Browser.PostBack("btnSave", Fields("RdoDues_DdlDay", "1", "RdoDues_DdlMonth", "1", "RdoDues_DdlYear", CStr(Now.Year)))
+        Db("UPDATE documenttypeproperty SET NewDocumentOnlyFromTemplate=1")
         Dim first As Object = Db("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID=@p0", id)
         Browser.Open("Action=3&ModeEdit=1&DocDetailID=" & first & "&DocumentID=" & id & "&DocumentShopID=1")
         Assert.Contains("Fish sauce", Browser.Text("tr2"))
         Assert.DoesNotContain("name=""chk""", Browser.Text("tr2"))
-        Browser.Open("Action=3&ModeEdit=1&DocDetailID=" & (CInt(first) + 1) & "&DocumentID=" & id & "&DocumentShopID=1")
-        Assert.Contains("name=""chk""", Browser.Text("tr1"))
     End Sub
 
     <Fact>
