@@ -40,20 +40,20 @@ Partial Public Class Inventory_PurchaseDocument_New
             Dim strError As String
             If checkConHQ = True Then
                 strError = ""
-                Dim decQty, decDiscount, decBeforeDiscount, decAfterDiscount As Decimal
+                Dim decQty, decDiscountAmount, decPricePerUnit, decDiscountPercent As Decimal
                 decQty = 0
-                decDiscount = 0
-                decBeforeDiscount = 0
-                decAfterDiscount = 0
+                decDiscountAmount = 0
+                decPricePerUnit = 0
+                decDiscountPercent = 0
                 If IsNumeric(txtAmount.Text) = True Then decQty = CDec(txtAmount.Text)
-                If IsNumeric(txtPricePerUnit.Text) = True Then decBeforeDiscount = CDec(txtPricePerUnit.Text)
+                If IsNumeric(txtPricePerUnit.Text) = True Then decPricePerUnit = CDec(txtPricePerUnit.Text)
                 If ddlDiscount.SelectedValue = 2 Then
-                    If IsNumeric(txtDiscount.Text) = True Then decAfterDiscount = CDec(txtDiscount.Text)
+                    If IsNumeric(txtDiscount.Text) = True Then decDiscountPercent = CDec(txtDiscount.Text)
                 Else
-                    If IsNumeric(txtDiscount.Text) = True Then decDiscount = CDec(txtDiscount.Text)
+                    If IsNumeric(txtDiscount.Text) = True Then decDiscountAmount = CDec(txtDiscount.Text)
                 End If
                 If Request.QueryString("Action") = 2 Then
-                    bolRes = AddMaterialInDocDetial(CInt(hdfMaterialID.Value), decQty, CInt(ddlUnit.SelectedValue), decBeforeDiscount, decDiscount, decAfterDiscount, CInt(ddlVAT.SelectedValue), strError)
+                    bolRes = AddMaterialInDocDetial(CInt(hdfMaterialID.Value), decQty, CInt(ddlUnit.SelectedValue), decPricePerUnit, decDiscountAmount, decDiscountPercent, CInt(ddlVAT.SelectedValue), strError)
                     If bolRes = True Then
                         Response.Redirect("PurchaseDocument_New.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                     Else
@@ -64,7 +64,7 @@ Partial Public Class Inventory_PurchaseDocument_New
                     End If
 
                 ElseIf Request.QueryString("Action") = 3 Then
-                    bolRes = UpdateMaterialInDocDetial(CInt(hdfIndexList.Value), CInt(hdfMaterialID.Value), decQty, CInt(ddlUnit.SelectedValue), decBeforeDiscount, decDiscount, decAfterDiscount, CInt(ddlVAT.SelectedValue), strError)
+                    bolRes = UpdateMaterialInDocDetial(CInt(hdfIndexList.Value), CInt(hdfMaterialID.Value), decQty, CInt(ddlUnit.SelectedValue), decPricePerUnit, decDiscountAmount, decDiscountPercent, CInt(ddlVAT.SelectedValue), strError)
                     If bolRes = True Then
                         Response.Redirect("PurchaseDocument_New.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                     Else
@@ -92,12 +92,12 @@ Partial Public Class Inventory_PurchaseDocument_New
 
         Dim strvalueList As String = ""
         Dim bolRes As Boolean = False
-        Dim bolRes_savestat As Boolean = False
+        Dim showDoc As Boolean = False
         Dim strError As String = ""
         Dim arrList As String()
 
 
-        Dim lstIndex As Integer()
+        Dim docDetailIDs As Integer()
 
 
         If checkConHQ = True Then
@@ -111,37 +111,37 @@ Partial Public Class Inventory_PurchaseDocument_New
                 strIDList = strvalueList
                 If strIDList.IndexOf(",") >= 0 Then
                     arrList = strIDList.Split(",")
-                    lstIndex = New Integer() {}
+                    docDetailIDs = New Integer() {}
                     Dim jj As Integer
                     For jj = 0 To arrList.Length - 1 Step 1
-                        ReDim Preserve lstIndex(lstIndex.Length)
-                        lstIndex(lstIndex.Length - 1) = CInt(arrList(jj))
+                        ReDim Preserve docDetailIDs(docDetailIDs.Length)
+                        docDetailIDs(docDetailIDs.Length - 1) = CInt(arrList(jj))
                     Next
                 Else
-                    lstIndex = New Integer() {}
-                    ReDim Preserve lstIndex(lstIndex.Length)
-                    lstIndex(lstIndex.Length - 1) = CInt(strIDList)
+                    docDetailIDs = New Integer() {}
+                    ReDim Preserve docDetailIDs(docDetailIDs.Length)
+                    docDetailIDs(docDetailIDs.Length - 1) = CInt(strIDList)
                 End If
 
-                If lstIndex.Count() > 0 Then
+                If docDetailIDs.Count() > 0 Then
                     If Request.QueryString("Action") = 2 Then
-                        bolRes = DeleteMaterialInDocDetail(lstIndex, strError)
+                        bolRes = DeleteMaterialInDocDetail(docDetailIDs, strError)
                         If bolRes = True Then
                             Response.Redirect("PurchaseDocument_New.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                         Else
                             msgResponse.Text = strError
-                            Call CheckDocument(staffID, strError, bolRes_savestat, docData)
+                            Call CheckDocument(staffID, strError, showDoc, docData)
                             Call DisableButton(docData)
                             Call ShowReport(docData, FocusControl.Initail)
 
                         End If
                     ElseIf Request.QueryString("Action") = 3 Then
-                        bolRes = DeleteMaterialInDocDetail(lstIndex, strError)
+                        bolRes = DeleteMaterialInDocDetail(docDetailIDs, strError)
                         If bolRes = True Then
                             Response.Redirect("PurchaseDocument_New.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                         Else
                             msgResponse.Text = strError
-                            Call CheckDocument(staffID, strError, bolRes_savestat, docData)
+                            Call CheckDocument(staffID, strError, showDoc, docData)
                             Call DisableButton(docData)
                             Call ShowReport(docData, FocusControl.Initail)
                         End If
