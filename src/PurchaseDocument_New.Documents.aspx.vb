@@ -150,12 +150,12 @@ Partial Class Inventory_PurchaseDocument_New
 
     Function StaffInfo(ByVal staffId As Integer) As String
         Dim resultText As String = ""
-        Dim meData As Staff_Data = Nothing
+        Dim staffData As Staff_Data = Nothing
         Dim staffName As String
         staffName = ""
 
-        If Staffs.StaffInfo(objDB, objCnn, staffId, meData, resultText) = True Then
-            staffName = meData.StaffFirstName & "  " & meData.StaffLastName
+        If Staffs.StaffInfo(objDB, objCnn, staffId, staffData, resultText) = True Then
+            staffName = staffData.StaffFirstName & "  " & staffData.StaffLastName
 
         Else
             staffName = ""
@@ -288,8 +288,6 @@ Partial Class Inventory_PurchaseDocument_New
     Protected Sub btnSave_ServerClick(sender As Object, e As EventArgs) Handles btnSave.ServerClick
         If checkConHQ = True Then
             Dim resultText As String = ""
-            Dim NewshopID() As String
-            Dim showDocText(2) As String
             If RdoDues_DdlDay.SelectedValue = -1 Or RdoDues_DdlMonth.SelectedValue = -1 Or RdoDues_DdlYear.SelectedValue = -1 Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.GetType(), "StockAlert", "alert('! ตรวจสอบวันที่จัดส่งสินค้าใหม่อีกครั้ง');", True)
             Else
@@ -322,31 +320,25 @@ Partial Class Inventory_PurchaseDocument_New
                         newDueDate = Nothing
                     End If
 
-                    Dim vendorEndNo As Integer = 0
+                    Dim vendorShopID As Integer = 0
                     If ddlAccountData.Items.Count > 0 Then
                         If ddlAccountData.SelectedValue = 0 Then
-                            vendorEndNo = ddlInv.SelectedValue
+                            vendorShopID = ddlInv.SelectedValue
                         Else
-                            vendorEndNo = ddlAccountData.SelectedValue
+                            vendorShopID = ddlAccountData.SelectedValue
                         End If
                     Else
-                        vendorEndNo = ddlInv.SelectedValue
+                        vendorShopID = ddlInv.SelectedValue
                     End If
 
                     If LoadNewDocument(hdfDocumentShopID.Value, hdfDocumentID.Value, 0, 0, resultText) = True Then
                         Dim noteText As String = ""
                         Dim invoiceText As String = ""
-                        Dim addForMe As Integer = 0
-                        If IsNumeric(txtDay.Text) Then
-                            addForMe = CInt(txtDay.Text)
-                        Else
-                            addForMe = 0
-                        End If
 
                         noteText = txtNote.Text.Replace("'", "").Replace("=", "")
                         invoiceText = txtInvoice.Text.Replace("'", "").Replace("=", "")
-                        If SaveDocument(ddlInv.SelectedValue, newDocumentDate, ddlVendor.SelectedValue, ddlVendorGroup.SelectedValue, vendorEndNo, noteText, invoiceText, _
-                                        ddlTermOfPayment.SelectedValue, addForMe, newDueDate, resultText) = False Then
+                        If SaveDocument(ddlInv.SelectedValue, newDocumentDate, ddlVendor.SelectedValue, ddlVendorGroup.SelectedValue, vendorShopID, noteText, invoiceText, _
+                                        ddlTermOfPayment.SelectedValue, creditDay, newDueDate, resultText) = False Then
                             msgResponse.Text = resultText
                             Dim showDoc As Boolean
                             CheckDocument(staffID, resultText, showDoc, docData)
@@ -381,18 +373,18 @@ Partial Class Inventory_PurchaseDocument_New
                         Else
                             newDueDate = Nothing
                         End If
-                        Dim vendorEndNo As Integer = 0
+                        Dim vendorShopID As Integer = 0
                         If ddlAccountData.Items.Count > 0 Then
                             If ddlAccountData.SelectedValue = 0 Then
-                                vendorEndNo = ddlInv.SelectedValue
+                                vendorShopID = ddlInv.SelectedValue
                             Else
-                                vendorEndNo = ddlAccountData.SelectedValue
+                                vendorShopID = ddlAccountData.SelectedValue
                             End If
                         Else
-                            vendorEndNo = ddlInv.SelectedValue
+                            vendorShopID = ddlInv.SelectedValue
                         End If
 
-                        If SaveDocument(shopID, newDocumentDate, ddlVendor.SelectedValue, ddlVendorGroup.SelectedValue, vendorEndNo, txtNote.Text.Replace("'", "").Replace("=", ""), txtInvoice.Text.Replace("'", "").Replace("=", ""), ddlTermOfPayment.SelectedValue, creditDay, newDueDate, resultText) = False Then
+                        If SaveDocument(shopID, newDocumentDate, ddlVendor.SelectedValue, ddlVendorGroup.SelectedValue, vendorShopID, txtNote.Text.Replace("'", "").Replace("=", ""), txtInvoice.Text.Replace("'", "").Replace("=", ""), ddlTermOfPayment.SelectedValue, creditDay, newDueDate, resultText) = False Then
                             msgResponse.Text = resultText
                             Dim showDoc As Boolean
                             CheckDocument(staffID, resultText, showDoc, docData)
