@@ -20,16 +20,11 @@ Partial Class Inventory_PurchaseDocument_New
     ''' material was just picked, that line is loaded into the editor controls.
     ''' </summary>
     Public Sub ShowReport(ByVal objDocData As Document_Data, ByVal actionBy As FocusControl)
-        Dim strStyleEven As String = ""
-        Dim strStyleOdd As String = ""
-        Dim output As String = ""
         Dim CountRows As Integer = 0
-        Dim t As Integer = 0
         Dim key As Integer = 0
-        Dim cssRowClass As String = ""
         Dim isEdit As Boolean = False
         Dim idx As Integer = 0
-        Dim materialName As String = ""
+        Dim resultText As String = ""
         Dim MaterialCode As String = ""
         Dim UnitData As Integer = 0
         Dim Amount As Decimal = 0
@@ -38,9 +33,7 @@ Partial Class Inventory_PurchaseDocument_New
         Dim Total As Decimal = 0
         Dim VAT As Integer = 0
         Dim DiscountType As Boolean = False
-        Dim Display As String = ""
 
-        Dim isPermitToUpdateBalance As Integer
         Dim CanEditOnlyAmount As Integer
 
         ' Discount type value 2 is a percent discount and 1 is an amount discount. This reads the
@@ -49,7 +42,6 @@ Partial Class Inventory_PurchaseDocument_New
         If ddlDiscount.SelectedValue = 2 Then
             DiscountType = True
         End If
-        Dim priPrice As Decimal = 0
 
         Dim canAddDocDetailOnlyFromTemplate As Integer = 0
         Dim isLockAddDocDetail As Integer = 0
@@ -196,7 +188,7 @@ Partial Class Inventory_PurchaseDocument_New
 
         ' This is added to rows with a quantity of zero or less, so those rows are rendered
         ' hidden.
-        Dim strEdit As String = "style=""display:none;"""
+        Dim strHidden As String = "style=""display:none;"""
 
         ' Delete is disabled when there are no item lines to select.
         If objDocData.DocDetailList.Count > 0 Then
@@ -282,10 +274,6 @@ Partial Class Inventory_PurchaseDocument_New
 
 
                 Else
-                    If objDocData.DocumentStatus = 1 Then
-
-                    End If
-
                     ' While CountRows is above -1, the edited line has not been reached yet, so
                     ' the row belongs before the editor.
                     If CountRows > -1 Then
@@ -294,16 +282,16 @@ Partial Class Inventory_PurchaseDocument_New
                         ' so the striping continues across the editor gap.
                         If idx = 0 Then
                             If objDocData.DocDetailList.Item(i).Amount <= 0 Then
-                                strMaterial.Append("<tr class=""row1""" & Display & " " & strEdit & ">")
+                                strMaterial.Append("<tr class=""row1"" " & strHidden & ">")
                             Else
-                                strMaterial.Append("<tr class=""row1""" & Display & ">")
+                                strMaterial.Append("<tr class=""row1"">")
                             End If
                             idx = 1
                         Else
                             If objDocData.DocDetailList.Item(i).Amount <= 0 Then
-                                strMaterial.Append("<tr class=""row0""" & Display & " " & strEdit & ">")
+                                strMaterial.Append("<tr class=""row0"" " & strHidden & ">")
                             Else
-                                strMaterial.Append("<tr class=""row0""" & Display & ">")
+                                strMaterial.Append("<tr class=""row0"">")
                             End If
                             idx = 0
                         End If
@@ -372,16 +360,16 @@ Partial Class Inventory_PurchaseDocument_New
                     Else
                         If idx = 0 Then
                             If objDocData.DocDetailList.Item(i).Amount <= 0 Then
-                                strMaterial1.Append("<tr class=""row1""" & Display & " " & strEdit & ">")
+                                strMaterial1.Append("<tr class=""row1"" " & strHidden & ">")
                             Else
-                                strMaterial1.Append("<tr class=""row1""" & Display & ">")
+                                strMaterial1.Append("<tr class=""row1"">")
                             End If
                             idx = 1
                         Else
                             If objDocData.DocDetailList.Item(i).Amount <= 0 Then
-                                strMaterial1.Append("<tr class=""row0""" & Display & " " & strEdit & ">")
+                                strMaterial1.Append("<tr class=""row0"" " & strHidden & ">")
                             Else
-                                strMaterial1.Append("<tr class=""row0""" & Display & ">")
+                                strMaterial1.Append("<tr class=""row0"">")
                             End If
                             idx = 0
                         End If
@@ -457,8 +445,8 @@ Partial Class Inventory_PurchaseDocument_New
             Dim _netPrice As Decimal = objDocData.DocSummary.NetPrice.ToString(formatObject.CurrencyFormat, InvC)
             Dim _totalVAT As Decimal = objDocData.DocSummary.TotalVAT.ToString(formatObject.CurrencyFormat, InvC)
 
-            Dim _summaryNeyPrice As Decimal = _netPrice + _totalVAT
-            lbGrandTotal.Text = _summaryNeyPrice.ToString(formatObject.CurrencyFormat, InvC)
+            Dim _grandTotal As Decimal = _netPrice + _totalVAT
+            lbGrandTotal.Text = _grandTotal.ToString(formatObject.CurrencyFormat, InvC)
 
             If bolDisplaySupplierMaterialCode Then
                 tdSubtotal.ColSpan = 10
@@ -516,7 +504,7 @@ Partial Class Inventory_PurchaseDocument_New
 
         ' This loads the edited line's stored values into the editor.
         If isEdit Then
-            Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, MaterialCode, materialName)
+            Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, MaterialCode, resultText)
             If data.Count > 0 Then
                 btnSaveMaterial.Disabled = False
                 ' A change in the editor keeps what was typed or chosen, a blank or non-numeric box
@@ -575,7 +563,7 @@ Partial Class Inventory_PurchaseDocument_New
 
         ElseIf Request.QueryString("selMaterial") IsNot Nothing And actionBy = FocusControl.Initail Then
 
-            Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, Request.QueryString("MaterialCode"), materialName)
+            Dim data As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, Request.QueryString("MaterialCode"), resultText)
             If data.Count > 0 Then
                 btnSaveMaterial.Disabled = False
                 txtCode.Text = Request.QueryString("MaterialCode")
