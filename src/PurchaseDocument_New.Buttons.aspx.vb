@@ -267,11 +267,11 @@ Partial Public Class Inventory_PurchaseDocument_New
                             res.ResultText = ""
                         Else
                             res.Status = False
-                            res.ResultText = strError.ToString()
+                            res.ResultText = strError
                         End If
                     Else
                         res.Status = False
-                        res.ResultText = strError.ToString()
+                        res.ResultText = strError
                     End If
 
 

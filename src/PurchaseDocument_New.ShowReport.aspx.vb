@@ -261,7 +261,7 @@ Partial Class Inventory_PurchaseDocument_New
                     ' This keeps the list position of the edited line for the postback.
                     hdfIndexList.Value = i
 
-                    filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode.ToString + "'"
+                    filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode + "'"
                     Dim foundRows As DataRow() = MaterialData.Select(filter)
 
                     ' GetUpperBound(0) is -1 on an empty result, so this branch runs only when a
@@ -306,17 +306,17 @@ Partial Class Inventory_PurchaseDocument_New
                             strMaterial.Append("<td style=""text-align:center;"">" _
                             & "<input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList.Item(i).DocDetailID & """>" _
                             & "</td>")
-                            strMaterial.Append("<td style=""text-align:left;""><a href=""PurchaseDocument_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(Convert.ToString(objDocData.DocDetailList.Item(i).MaterialCode)) & "</a></td>")
+                            strMaterial.Append("<td style=""text-align:left;""><a href=""PurchaseDocument_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList.Item(i).MaterialCode) & "</a></td>")
                         Else
                             strMaterial.Append("<td style=""text-align:center;""></td>")
-                            strMaterial.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(Convert.ToString(objDocData.DocDetailList.Item(i).MaterialCode)) & "</td>")
+                            strMaterial.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList.Item(i).MaterialCode) & "</td>")
 
                         End If
 
                         ' This adds one extra column. The summary cells below widen from 9 to 10
                         ' to match.
                         If bolDisplaySupplierMaterialCode Then 'Show Supplier Material Code
-                            filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode.ToString + "'"
+                            filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode + "'"
                             Dim foundRows As DataRow() = MaterialData.Select(filter)
 
                             If foundRows.GetUpperBound(0) >= 0 Then
@@ -380,14 +380,14 @@ Partial Class Inventory_PurchaseDocument_New
                             strMaterial1.Append("<td style=""text-align:center;"">" _
                             & "<input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList.Item(i).DocDetailID & """>" _
                             & "</td>")
-                            strMaterial1.Append("<td style=""text-align:left;""><a href=""PurchaseDocument_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(Convert.ToString(objDocData.DocDetailList.Item(i).MaterialCode)) & "</a></td>")
+                            strMaterial1.Append("<td style=""text-align:left;""><a href=""PurchaseDocument_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList.Item(i).MaterialCode) & "</a></td>")
                         Else
                             strMaterial1.Append("<td style=""text-align:center;""></td>")
-                            strMaterial1.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(Convert.ToString(objDocData.DocDetailList.Item(i).MaterialCode)) & "</td>")
+                            strMaterial1.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList.Item(i).MaterialCode) & "</td>")
                         End If
 
                         If bolDisplaySupplierMaterialCode Then 'Show Supplier Material Code
-                            filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode.ToString + "'"
+                            filter = "materialcode='" + docData.DocDetailList.Item(i).MaterialCode + "'"
                             Dim foundRows As DataRow() = MaterialData.Select(filter)
 
                             If foundRows.GetUpperBound(0) >= 0 Then
