@@ -166,7 +166,7 @@ Partial Class Inventory_PurchaseDocument_New
     End Sub
 
     Public Sub ShopInfo(ByVal selShop As Integer)
-        Dim shopData As New List(Of ClsWebInventory.Shop_Data)
+        Dim shopData As List(Of ClsWebInventory.Shop_Data)
         Dim InvData As New List(Of POSInventoryPOROModule.ListInventory_Data)
         Dim errmess As String = ""
         objInv.ListInventoryName(staffRoleID, 1, InvData, errmess)
@@ -198,7 +198,7 @@ Partial Class Inventory_PurchaseDocument_New
     End Sub
 
     Public Sub CompanyProfile()
-        Dim companyInfoDT As New System.Data.DataTable
+        Dim companyInfoDT As System.Data.DataTable
         companyInfoDT = objDB.List("SELECT * FROM companyprofile", objCnn)
         ddlAccountData.Items.Clear()
         If companyInfoDT.Rows.Count > 0 Then
@@ -245,7 +245,7 @@ Partial Class Inventory_PurchaseDocument_New
         Dim vendorList As New List(Of POSInventoryPOROModule.ListVendorDetail_Data)
         Dim err As String = ""
         ddlVendor.Items.Clear()
-        Dim dt As New DataTable
+        Dim dt As DataTable
         dt = objDB.List("select * from vendorgroup where vendorgroupid=" & vendorGroupID, objCnn)
         If dt.Rows.Count > 0 Then
             ' The vendorShop argument is replaced here, so the caller's value never reaches
@@ -286,13 +286,13 @@ Partial Class Inventory_PurchaseDocument_New
     End Sub
 
     Public Sub DisableButton(ByVal docData As POSInventoryPOROModule.Document_Data)
-        Dim focus As String = ""
+        Dim strOpenPopup As String = ""
 
         ' The messages are placed inside single-quoted script text, so msgSave and msgDelete must
         ' not contain a single quote.
         btnSave.Attributes("onclick") = "if (! confirm('" & msgSave & "')) return false;"
         btnDelete.Attributes("onclick") = "if (! confirm('" & msgDelete & "')) return false;"
-        focus = "window.open('EDI.aspx?a=0" & pms_url & "&ROPOAction=1','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
+        strOpenPopup = "window.open('EDI.aspx?a=0" & pms_url & "&ROPOAction=1','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
 
         ' A status other than 0, -1, 1, 2, 3, 4 or 99 matches no case, so these buttons keep the
         ' state and display given in the markup.
@@ -395,7 +395,7 @@ Partial Class Inventory_PurchaseDocument_New
                 btnEditDocumentfromTemplate.Style.Add("display", "none")
                 ' Only statuses 2, 3, 4 and 99 open the EDI page in a new window on load. A second
                 ' registration under the same type and key in one request is ignored.
-                Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", focus, True)
+                Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
         End Select
 
         ' These checks run after the status switch, so they override whatever it set. With
@@ -426,10 +426,8 @@ Partial Class Inventory_PurchaseDocument_New
     End Sub
 
     Public Sub UnitName(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal actionby As FocusControl, ByVal editDocDetailID As Integer, ByVal materialID As Integer, ByVal selUnitID As Integer, ByVal ShopID As Integer)
-        Dim unitList As New List(Of POSInventoryPOROModule.MaterialUnitForDocDetail_Data)
+        Dim unitList As List(Of POSInventoryPOROModule.MaterialUnitForDocDetail_Data)
         Dim listItem As ListItem
-        Dim errorMessage As String = ""
-        Dim focus As String = ""
 
         ddlUnit.Items.Clear()
         Dim currentMaterialUnitID As Integer = 0
@@ -485,13 +483,11 @@ Partial Class Inventory_PurchaseDocument_New
         Dim amount As Decimal
         Dim price As Decimal = 0D
         Dim isDiscountInPercent As Boolean = False
-        Dim disc As Decimal = 0D
         Dim discount As Decimal
         Dim total As Decimal = 0D
-        Dim bolIsEDI As Boolean
+        Dim showDoc As Boolean
 
         amount = 0D
-        disc = 0D
         discount = 0D
 
         ' Discount type value 2 means the discount is a percentage, and any other value is passed
@@ -572,7 +568,7 @@ Partial Class Inventory_PurchaseDocument_New
             ' When loading fails, the message is shown and CheckDocument supplies the document
             ' state that sets the buttons and the report.
             msgResponse.Text = errorMessage
-            CheckDocument(staffID, errorMessage, bolIsEDI, docData)
+            CheckDocument(staffID, errorMessage, showDoc, docData)
             DisableButton(docData)
             ShowReport(docData, FocusControl.Initail)
         End If
