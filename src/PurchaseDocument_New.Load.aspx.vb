@@ -17,28 +17,6 @@ Imports ClsWebInventory.InventoryUtil
 Partial Class Inventory_PurchaseDocument_New
     Inherits System.Web.UI.Page
 
-#Region "Variable"
-    'Database conection
-
-    'Format number
-
-    'Session Check
-
-    'Language variable class
-
-    'URL parameter
-
-    'Confirm Dialog
-
-#End Region
-
-#Region "Controls"
-#End Region
-
-#Region "Page Event"
-#End Region
-
-
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
 
         If (User.Identity.IsAuthenticated = True) Then
@@ -101,7 +79,6 @@ Partial Class Inventory_PurchaseDocument_New
 
 
             Dim dttGet As DataTable
-            dttGet = New DataTable
             Dim IntPrint As Integer = 0
 
             dttGet = objDB.List(("SELECT PropertyValue FROM ProgramPropertyValue WHERE ProgramTypeID=3 AND PropertyID=16 AND KeyID=1"), objCnn)
@@ -115,8 +92,6 @@ Partial Class Inventory_PurchaseDocument_New
             End If
 
             Dim dttDocumentTypeProperty As DataTable
-
-            dttDocumentTypeProperty = New DataTable()
 
             dttDocumentTypeProperty = objDB.List("SELECT * FROM documenttypeproperty WHERE documenttypeid=1", objCnn)
 
@@ -155,7 +130,7 @@ Partial Class Inventory_PurchaseDocument_New
             '#Check Connection is HQ or not
             If POConnection = 99 Then
 
-                Dim lstIPConnection As New List(Of IPConnection_Data)
+                Dim lstIPConnection As List(Of IPConnection_Data)
                 If (IsNumeric(Request.QueryString("Action"))) AndAlso CDbl(Request.QueryString("Action")) = 2 Then
                     lstIPConnection = Shops.GetIPConnection(objDB, objCnn, Request.QueryString("DocumentShopID"), ResultText)
                 ElseIf (ddlInv.SelectedValue = "") Then
@@ -330,7 +305,6 @@ Partial Class Inventory_PurchaseDocument_New
                                 ' Action = 2 Load to object and display
                             ElseIf (CDbl(Request.QueryString("Action")) = 2) Then
                                 If (Me.LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), ResultText) = True) Then
-                                    '-------Beta Disabling all button except add more material buttoon----
                                     Me.DisableButton(Me.docData)
                                     Me.ShowReport(Me.docData, FocusControl.Initail)
                                     If (Request.QueryString("ModeEdit") IsNot Nothing) Then
@@ -341,21 +315,18 @@ Partial Class Inventory_PurchaseDocument_New
                                 Else
                                     Me.msgResponse.Text = ResultText
                                     Me.CheckDocument(Me.staffID, ResultText, False, Me.docData)
-                                    '-------Beta Disabling all button except add more material buttoon----
                                     Me.DisableButton(Me.docData)
                                     Me.ShowReport(Me.docData, FocusControl.Initail)
                                 End If
                             ElseIf (CDbl(Request.QueryString("Action")) = 3) Then
                                 If (Request.QueryString("ModeEdit") IsNot Nothing) Then
                                     If (Me.LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), 0, 0, ResultText) = True) Then
-                                        '-------Beta Disabling all button except add more material buttoon----
                                         Me.DisableButton(Me.docData)
                                         Me.ShowReport(Me.docData, FocusControl.Initail)
                                         txtAmount.Focus()
                                     Else
                                         Me.msgResponse.Text = ResultText
                                         Me.CheckDocument(Me.staffID, ResultText, False, Me.docData)
-                                        '-------Beta Disabling all button except add more material buttoon----
                                         Me.DisableButton(Me.docData)
                                         Me.ShowReport(Me.docData, FocusControl.Initail)
                                     End If
@@ -405,7 +376,7 @@ Partial Class Inventory_PurchaseDocument_New
 
 
     Public Function CreateNewDocument(ByVal refDocumentID As Integer, ByVal refDocumentShopID As Integer, ByVal refDocumentStatus As Integer, ByRef resultText As String) As Boolean
-        If (objInv.NewRODocumentFromPO(1, refDocumentID, refDocumentShopID, refDocumentStatus, refDocumentShopID, docData, resultText) = True) Then
+        If (objInv.NewRODocumentFromPO(DocumentType.PO, refDocumentID, refDocumentShopID, refDocumentStatus, refDocumentShopID, docData, resultText) = True) Then
             Me.hdfDocumentID.Value = docData.DocumentID
             Me.hdfDocumentShopID.Value = docData.DocumentShopID
             CreateNewDocument = True
@@ -419,11 +390,9 @@ Partial Class Inventory_PurchaseDocument_New
     '#Set Language 
     Sub SetLanguage()
         Try
-            Dim langNumber As Integer
             Dim langFile As String
             Dim xmlPath As String
 
-            langNumber = 0
             langFile = "Language02.xml"
             xmlPath = Request.PhysicalApplicationPath
 
