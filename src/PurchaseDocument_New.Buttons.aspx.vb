@@ -164,7 +164,7 @@ Partial Public Class Inventory_PurchaseDocument_New
                                 & "&selInvID=" & ddlInv.SelectedValue & "&DocumentTypeID=1" & pms_url) & "','_blank','width=800,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1')"
 
 
-            Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
 
 
         End If
@@ -185,7 +185,7 @@ Partial Public Class Inventory_PurchaseDocument_New
 
                 strOpenPopup = "window.open('" & HttpUtility.JavaScriptStringEncode("Report/CRReportPurchase.aspx?DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & "&DocumentTypeID=1" & pms_url) & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
             End If
-            Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
 
         End If
     End Sub
@@ -194,7 +194,7 @@ Partial Public Class Inventory_PurchaseDocument_New
         If checkConHQ = True Then
             Dim strOpenPopup As String = ""
             strOpenPopup = "window.open('" & HttpUtility.JavaScriptStringEncode("SearchMaterials.aspx?Action=" & Request.QueryString("Action") & "&RequestFormID=PurchaseDocument_New&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url) & "', '', 'width=800,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"
-            Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
         End If
     End Sub
 
@@ -212,7 +212,7 @@ Partial Public Class Inventory_PurchaseDocument_New
         strOpenPopup = "window.open('" & HttpUtility.JavaScriptStringEncode("SearchVendors.aspx?Action=" & action & "&RequestFormID=PurchaseDocument_New&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url) & "', '', 'width=800,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"
 
 
-        Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+        Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
     End Sub
 
 #Region "Approve, Cancel"
@@ -317,13 +317,13 @@ Partial Public Class Inventory_PurchaseDocument_New
 
 
 
-        Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+        Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
     End Sub
 
     Protected Sub btnSendPoToSPA_ServerClick(sender As Object, e As EventArgs) Handles btnSendPoToSPA.ServerClick
         Dim strOpenPopup As String = ""
         strOpenPopup = "window.open('" & HttpUtility.JavaScriptStringEncode("EDI.aspx?a=0" & pms_url & "&ROPOAction=1") & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
-        Page.ClientScript.RegisterStartupScript(Me.[GetType](), "KEY", strOpenPopup, True)
+        Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", strOpenPopup, True)
     End Sub
 End Class
 Public Class ResultsData
